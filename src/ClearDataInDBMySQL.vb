@@ -17,7 +17,7 @@ Public Class ClearDataInDBMySQL
     End Function
 
     Public Shared Function DeleteSaleInSelectDate(ByVal dbUtil As POSControl.CDBUtil, ByVal objCnn As MySqlConnection, ByVal objTrans As MySqlTransaction, ByVal dSaleDate As Date, ByVal dtAllTable As DataTable, ByVal selComID As Integer, ByVal saleDocTypeID As String) As Integer
-        Dim strSql, strAmount, strElement, strDocTransList, strTransactionList As String
+        Dim strSql, strOriginalTransList, strElement, strDocTransList, strTransactionList As String
         Dim strCouponList, tmpSql, toDate, strComputerID As String
         Dim dtCupVou, dtVou, dtComputerID, dtMax As DataTable
         Dim k, i As Integer
@@ -59,7 +59,7 @@ Public Class ClearDataInDBMySQL
                 strTransactionList &= dtMax.Rows(k).Item("TransactionID") & ", "
             Next
             strDocTransList = " ToTransactionID IN (" & Mid(strTransactionList, 1, Len(strTransactionList) - 2) & " ) AND ToComputerID = " & strComputerID
-            strAmount = " OriginalTransactionID IN (" & Mid(strTransactionList, 1, Len(strTransactionList) - 2) & " ) AND " & _
+            strOriginalTransList = " OriginalTransactionID IN (" & Mid(strTransactionList, 1, Len(strTransactionList) - 2) & " ) AND " & _
                 " OriginalComputerID = " & strComputerID
             strTransactionList = " TransactionID IN (" & Mid(strTransactionList, 1, Len(strTransactionList) - 2) & " ) AND ComputerID = " & strComputerID
             strSql = "Select CouponDiscountID, CouponDiscountTypeID From OrderTransaction Where " & strTransactionList & " AND CouponDiscountID <> 0 AND CouponDiscountTypeID <> 0 "
@@ -192,16 +192,16 @@ Public Class ClearDataInDBMySQL
             strSql = "Delete From HistoryOfMoveTable Where " & strDocTransList
             dbUtil.sqlExecute(strSql, objCnn, objTrans)
 
-            strSql = "Delete From SplitOrderTransaction Where " & strAmount
+            strSql = "Delete From SplitOrderTransaction Where " & strOriginalTransList
             dbUtil.sqlExecute(strSql, objCnn, objTrans)
 
-            strSql = "Delete From SplitOrderTransactionFront Where " & strAmount
+            strSql = "Delete From SplitOrderTransactionFront Where " & strOriginalTransList
             dbUtil.sqlExecute(strSql, objCnn, objTrans)
 
-            strSql = "Delete From SplitOrderDetail Where " & strAmount
+            strSql = "Delete From SplitOrderDetail Where " & strOriginalTransList
             dbUtil.sqlExecute(strSql, objCnn, objTrans)
 
-            strSql = "Delete From SplitOrderDetailFront Where " & strAmount
+            strSql = "Delete From SplitOrderDetailFront Where " & strOriginalTransList
             dbUtil.sqlExecute(strSql, objCnn, objTrans)
 
             arrDR = dtAllTable.Select("Name = 'OrderVoucherDiscountDetail'")
