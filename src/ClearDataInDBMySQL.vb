@@ -19,7 +19,7 @@ Public Class ClearDataInDBMySQL
     Public Shared Function DeleteSaleInSelectDate(ByVal dbUtil As POSControl.CDBUtil, ByVal objCnn As MySqlConnection, ByVal objTrans As MySqlTransaction, ByVal dSaleDate As Date, ByVal dtAllTable As DataTable, ByVal selComID As Integer, ByVal saleDocTypeID As String) As Integer
         Dim strSql, strOriginalTransList, strElement, strDocTransList, strTransactionList As String
         Dim strCouponList, tmpSql, toDate, strComputerID As String
-        Dim dtCupVou, dtVou, dtComputerID, dtMax As DataTable
+        Dim dtCupVou, dtVou, dtComputerID, dtList As DataTable
         Dim k, i As Integer
         Dim arrDR() As DataRow
         Dim saleDate As String = FormatDateForMySQL(dSaleDate) & " "
@@ -52,11 +52,11 @@ Public Class ClearDataInDBMySQL
         For i = 0 To dtComputerID.Rows.Count - 1
             strComputerID = dtComputerID.Rows(i).Item("ComputerID")
             strSql = "Select TransactionID, ComputerID From ClearSaleDateTemp Where ComputerID = " & dtComputerID.Rows(i).Item("ComputerID")
-            dtMax = dbUtil.List(strSql, objCnn, objTrans)
+            dtList = dbUtil.List(strSql, objCnn, objTrans)
 
             strTransactionList = ""
-            For k = 0 To dtMax.Rows.Count - 1
-                strTransactionList &= dtMax.Rows(k).Item("TransactionID") & ", "
+            For k = 0 To dtList.Rows.Count - 1
+                strTransactionList &= dtList.Rows(k).Item("TransactionID") & ", "
             Next
             strDocTransList = " ToTransactionID IN (" & Mid(strTransactionList, 1, Len(strTransactionList) - 2) & " ) AND ToComputerID = " & strComputerID
             strOriginalTransList = " OriginalTransactionID IN (" & Mid(strTransactionList, 1, Len(strTransactionList) - 2) & " ) AND " & _
@@ -280,9 +280,9 @@ Public Class ClearDataInDBMySQL
             End If
 
             strSql = "Select PackageID, ProductLevelID From PackageDetail Where " & strTransactionList
-            dtMax = dbUtil.List(strSql, objCnn, objTrans)
-            For k = 0 To dtMax.Rows.Count - 1
-                strElement = " PackageID = " & dtMax.Rows(k).Item("PackageID") & "  AND ProductLevelID = " & dtMax.Rows(k).Item("ProductLevelID") & " "
+            dtList = dbUtil.List(strSql, objCnn, objTrans)
+            For k = 0 To dtList.Rows.Count - 1
+                strElement = " PackageID = " & dtList.Rows(k).Item("PackageID") & "  AND ProductLevelID = " & dtList.Rows(k).Item("ProductLevelID") & " "
                 strSql = "Delete From PackageDetail Where" & strElement
                 dbUtil.sqlExecute(strSql, objCnn, objTrans)
                 strSql = "Delete From PackageHistory Where " & strElement
@@ -294,13 +294,13 @@ Public Class ClearDataInDBMySQL
 
             strSql = "Select CardID, ProductLevelID, PayTypeID, Sum(Amount) as PayAmount " & _
                     "From PrepaidCardHistory Where " & strTransactionList & " Group by CardID, ProductLevelID, PayTypeID "
-            dtMax = dbUtil.List(strSql, objCnn, objTrans)
-            For k = 0 To dtMax.Rows.Count - 1
+            dtList = dbUtil.List(strSql, objCnn, objTrans)
+            For k = 0 To dtList.Rows.Count - 1
                 strSql = " Update PrepaidCardInfo " & _
-                         " Set CurrentAmountMoney = CurrentAmountMoney - " & dtMax.Rows(k).Item("PayAmount") & " Where " & _
-                         "CardID = " & dtMax.Rows(k).Item("CardID") & " AND " & _
-                         "ProductLevelID = " & dtMax.Rows(k).Item("ProductLevelID") & " AND " & _
-                         "PayTypeID = " & dtMax.Rows(k).Item("PayTypeID")
+                         " Set CurrentAmountMoney = CurrentAmountMoney - " & dtList.Rows(k).Item("PayAmount") & " Where " & _
+                         "CardID = " & dtList.Rows(k).Item("CardID") & " AND " & _
+                         "ProductLevelID = " & dtList.Rows(k).Item("ProductLevelID") & " AND " & _
+                         "PayTypeID = " & dtList.Rows(k).Item("PayTypeID")
 
                 dbUtil.sqlExecute(strSql, objCnn, objTrans)
             Next
@@ -309,12 +309,12 @@ Public Class ClearDataInDBMySQL
 
             strSql = "Select CardID, ProductLevelID, Sum(Amount) as PayAmount " & _
                     "From SmartcardHistory Where " & strTransactionList & " Group by CardID, ProductLevelID "
-            dtMax = dbUtil.List(strSql, objCnn, objTrans)
-            For k = 0 To dtMax.Rows.Count - 1
+            dtList = dbUtil.List(strSql, objCnn, objTrans)
+            For k = 0 To dtList.Rows.Count - 1
                 strSql = " Update SmartcardInfo " & _
-                         " Set CurrentAmountMoney = CurrentAmountMoney - " & dtMax.Rows(k).Item("PayAmount") & " Where " & _
-                         "CardID = " & dtMax.Rows(k).Item("CardID") & " AND " & _
-                         "ProductLevelID = " & dtMax.Rows(k).Item("ProductLevelID")
+                         " Set CurrentAmountMoney = CurrentAmountMoney - " & dtList.Rows(k).Item("PayAmount") & " Where " & _
+                         "CardID = " & dtList.Rows(k).Item("CardID") & " AND " & _
+                         "ProductLevelID = " & dtList.Rows(k).Item("ProductLevelID")
 
                 dbUtil.sqlExecute(strSql, objCnn, objTrans)
             Next
@@ -338,11 +338,11 @@ Public Class ClearDataInDBMySQL
 
             'Clear Session, SessionAdjustAmountInAccount
             strSql = "Select SessionID, ComputerID From Session Where SessionDate = " & saleDate & " AND ComputerID = " & dtComputerID.Rows(i).Item("ComputerID")
-            dtMax = dbUtil.List(strSql, objCnn, objTrans)
+            dtList = dbUtil.List(strSql, objCnn, objTrans)
 
             strTransactionList = ""
-            For k = 0 To dtMax.Rows.Count - 1
-                strTransactionList &= dtMax.Rows(k).Item("SessionID") & ", "
+            For k = 0 To dtList.Rows.Count - 1
+                strTransactionList &= dtList.Rows(k).Item("SessionID") & ", "
             Next
 
             If strTransactionList <> "" Then
@@ -390,11 +390,11 @@ Public Class ClearDataInDBMySQL
 
 
         strSql = "Select Distinct ProductLevelID From ComputerAccess " & tmpSql
-        dtMax = dbUtil.List(strSql, objCnn, objTrans)
+        dtList = dbUtil.List(strSql, objCnn, objTrans)
 
         tmpSql = ""
-        For k = 0 To dtMax.Rows.Count - 1
-            tmpSql &= dtMax.Rows(k).Item("ProductLevelID") & ", "
+        For k = 0 To dtList.Rows.Count - 1
+            tmpSql &= dtList.Rows(k).Item("ProductLevelID") & ", "
         Next
         If tmpSql <> "" Then
             tmpSql = Mid(tmpSql, 1, Len(tmpSql) - 2)
@@ -404,15 +404,15 @@ Public Class ClearDataInDBMySQL
 
         strSql = "Select DocumentID, ShopID From Document Where ProductLevelID IN (" & _
                     tmpSql & ") AND DocumentTypeID IN (" & saleDocTypeID & ") AND  DocumentDate = " & saleDate
-        dtMax = dbUtil.List(strSql, objCnn, objTrans)
-        For k = 0 To dtMax.Rows.Count - 1
-            strSql = "Delete From Document Where DocumentID = " & dtMax.Rows(k).Item("DocumentID") & _
-                        " AND ShopID = " & dtMax.Rows(k).Item("ShopID")
+        dtList = dbUtil.List(strSql, objCnn, objTrans)
+        For k = 0 To dtList.Rows.Count - 1
+            strSql = "Delete From Document Where DocumentID = " & dtList.Rows(k).Item("DocumentID") & _
+                        " AND ShopID = " & dtList.Rows(k).Item("ShopID")
 
             dbUtil.sqlExecute(strSql, objCnn, objTrans)
 
-            strSql = "Delete From DocDetail Where DocumentID = " & dtMax.Rows(k).Item("DocumentID") & _
-                    " AND ShopID = " & dtMax.Rows(k).Item("ShopID")
+            strSql = "Delete From DocDetail Where DocumentID = " & dtList.Rows(k).Item("DocumentID") & _
+                    " AND ShopID = " & dtList.Rows(k).Item("ShopID")
 
             dbUtil.sqlExecute(strSql, objCnn, objTrans)
         Next
@@ -422,25 +422,25 @@ Public Class ClearDataInDBMySQL
                 " UNION Select SaleDocumentID, SaleDocShopID From SaleDocumentHistory Where ProductLevelID IN (" & _
                 tmpSql & ") AND DocumentTypeID IN (" & saleDocTypeID & ") AND  DocumentDate = " & saleDate
 
-        dtMax = dbUtil.List(strSql, objCnn, objTrans)
-        For k = 0 To dtMax.Rows.Count - 1
-            strSql = "Delete From SaleDocumentFront Where SaleDocumentID = " & dtMax.Rows(k).Item("SaleDocumentID") & _
-                        " AND " & " SaleDocShopID = " & dtMax.Rows(k).Item("SaleDocShopID")
+        dtList = dbUtil.List(strSql, objCnn, objTrans)
+        For k = 0 To dtList.Rows.Count - 1
+            strSql = "Delete From SaleDocumentFront Where SaleDocumentID = " & dtList.Rows(k).Item("SaleDocumentID") & _
+                        " AND " & " SaleDocShopID = " & dtList.Rows(k).Item("SaleDocShopID")
 
             dbUtil.sqlExecute(strSql, objCnn, objTrans)
 
-            strSql = "Delete From SaleDocumentHistory Where SaleDocumentID = " & dtMax.Rows(k).Item("SaleDocumentID") & _
-                    " AND " & " SaleDocShopID = " & dtMax.Rows(k).Item("SaleDocShopID")
+            strSql = "Delete From SaleDocumentHistory Where SaleDocumentID = " & dtList.Rows(k).Item("SaleDocumentID") & _
+                    " AND " & " SaleDocShopID = " & dtList.Rows(k).Item("SaleDocShopID")
 
             dbUtil.sqlExecute(strSql, objCnn, objTrans)
 
-            strSql = "Delete From SaleDocDetailFront Where SaleDocumentID = " & dtMax.Rows(k).Item("SaleDocumentID") & _
-                        " AND " & " SaleDocShopID = " & dtMax.Rows(k).Item("SaleDocShopID")
+            strSql = "Delete From SaleDocDetailFront Where SaleDocumentID = " & dtList.Rows(k).Item("SaleDocumentID") & _
+                        " AND " & " SaleDocShopID = " & dtList.Rows(k).Item("SaleDocShopID")
 
             dbUtil.sqlExecute(strSql, objCnn, objTrans)
 
-            strSql = "Delete From SaleDocDetailHistory Where SaleDocumentID = " & dtMax.Rows(k).Item("SaleDocumentID") & _
-                        " AND " & " SaleDocShopID = " & dtMax.Rows(k).Item("SaleDocShopID")
+            strSql = "Delete From SaleDocDetailHistory Where SaleDocumentID = " & dtList.Rows(k).Item("SaleDocumentID") & _
+                        " AND " & " SaleDocShopID = " & dtList.Rows(k).Item("SaleDocShopID")
 
             dbUtil.sqlExecute(strSql, objCnn, objTrans)
         Next
@@ -478,14 +478,14 @@ Public Class ClearDataInDBMySQL
             strSql = "Select * From SessionBankAccountDetail Where AccountDate >= " & saleDate & _
                         " AND AccountDate <= " & saleDate & _
                         " AND AccountShop IN (" & tmpSql & ") "
-            dtMax = dbUtil.List(strSql, objCnn, objTrans)
-            For k = 0 To dtMax.Rows.Count - 1
+            dtList = dbUtil.List(strSql, objCnn, objTrans)
+            For k = 0 To dtList.Rows.Count - 1
                 strSql = "Delete From SessionBankAccountLink Where AccountID = " & _
-                        dtMax.Rows(k).Item("AccountID") & " AND AccountShopID = " & _
-                        dtMax.Rows(k).Item("AccountShopID")
+                        dtList.Rows(k).Item("AccountID") & " AND AccountShopID = " & _
+                        dtList.Rows(k).Item("AccountShopID")
                 dbUtil.sqlExecute(strSql, objCnn, objTrans)
             Next
-            If dtMax.Rows.Count > 0 Then
+            If dtList.Rows.Count > 0 Then
                 strSql = "Delete From SessionBankAccountDetail Where AccountDate >= " & saleDate & _
                             " AND AccountDate <= " & saleDate & _
                             " AND AccountShop IN (" & tmpSql & ") "
